@@ -1,0 +1,116 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports Xunit
+
+Public Class Form1Tests
+
+    ' Answers each dialog that the form opens: fills its text box, where it has one, and presses OK.
+    Private Shared Function AnswerDialogs(ByVal main As Form, ByVal answer As String, ByVal seen As List(Of String)) As Timer
+        Dim answerer As New Timer With {.Interval = 200}
+        AddHandler answerer.Tick,
+            Sub()
+                For Each dialog As Form In Application.OpenForms.Cast(Of Form).ToList()
+                    If dialog Is main Then Continue For
+                    seen.Add(dialog.GetType().Name)
+                    For Each box In Descendants(dialog).OfType(Of TextBox)()
+                        box.Text = answer
+                    Next
+                    Descendants(dialog).OfType(Of Button)().First(Function(b) b.Text = "OK").PerformClick()
+                Next
+            End Sub
+        answerer.Start()
+        Return answerer
+    End Function
+
+    Private Shared Function Descendants(ByVal parent As Control) As IEnumerable(Of Control)
+        Return parent.Controls.Cast(Of Control).SelectMany(Function(c) {c}.Concat(Descendants(c)))
+    End Function
+
+    ' A FITS header: 80-character cards, SIMPLE first (unless another first card is given), END last.
+    Private Shared Sub WriteFits(ByVal path As String, ByVal exposure As String, Optional ByVal first As String = "SIMPLE")
+        Dim cards = {first.PadRight(8) & "=                    T", "IMAGETYP= 'Light Frame'", "FILTER  = 'Red     '",
+                     "CENTALT = '45.5'", "EXPTIME = " & exposure.PadLeft(20), "XBINNING=                    2", "END"}
+        File.WriteAllText(path, String.Concat(cards.Select(Function(c) c.PadRight(80))).PadRight(2880))
+    End Sub
+
+    Private Shared Function NewFolder() As String
+        Dim folder = Path.Combine(Path.GetTempPath(), "altitudes-tests-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Path.Combine(folder, "night2"))
+        Return folder
+    End Function
+
+    Private Shared Function Run(ByVal folder As String, ByVal seen As List(Of String)) As Form1
+        Dim main As New Form1()
+        main.Show()
+        main.FolderBrowserDialog1.SelectedPath = folder
+        Dim answerer = AnswerDialogs(main, "300", seen)
+        main.SltExpTime.PerformClick()
+        main.Button1.PerformClick()
+        answerer.Stop()
+        Return main
+    End Function
+
+    <Fact>
+    Public Sub StartRunsTheAltitudesWindow()
+        Dim title As String = Nothing
+        Dim entry = GetType(Form1).Assembly.EntryPoint
+        Dim onIdle As EventHandler =
+            Sub()
+                title = Application.OpenForms(0).GetType().Name & " " & Application.OpenForms(0).Text
+                Application.OpenForms(0).Close()
+            End Sub
+        AddHandler Application.Idle, onIdle
+        entry.Invoke(Nothing, If(entry.GetParameters().Length = 0, Nothing, {New String() {}}))
+        RemoveHandler Application.Idle, onIdle
+        Assert.Equal("Form1 Altitudes", title)
+    End Sub
+
+    <Fact>
+    Public Sub SelectExposureTimeShowsTheValue()
+        Dim main As New Form1()
+        main.Show()
+        Dim answerer = AnswerDialogs(main, "300", New List(Of String))
+        main.SltExpTime.PerformClick()
+        answerer.Stop()
+        Assert.Equal("300", main.TextBox2.Text)
+        Assert.True(main.TextBox2.Visible)
+        main.Close()
+    End Sub
+
+    <Fact>
+    Public Sub SelectFolderWritesTheReportOfMatchingFrames()
+        Dim folder = NewFolder()
+        WriteFits(Path.Combine(folder, "M31_001.fit"), "300.")
+        WriteFits(Path.Combine(folder, "night2", "M31_002.fit"), "300")
+        WriteFits(Path.Combine(folder, "M31_003.fit"), "60.")
+        WriteFits(Path.Combine(folder, "M31_SyncImage.fit"), "300.")
+        WriteFits(Path.Combine(folder, "M31_004.fit"), "300.", "XTENSION")
+
+        Dim main = Run(folder, New List(Of String))
+
+        Dim report = File.ReadAllLines(Path.Combine(folder, "Altitudes-Red 300s.txt"))
+        Assert.Equal(3, report.Length)
+        Assert.Equal("      Exposure Name                   Type     Filter   Alt     Sec  Bin", report(0))
+        Dim rows = report.Skip(1).OrderBy(Function(r) r.Length).ToArray()
+        Assert.Matches("^[12]     .*M31_001\.fit    Light    Red    45\.5    300    2$", rows(0))
+        Assert.Matches("^[12]     .*M31_002\.fit    Light    Red    45\.5    300    2$", rows(1))
+        Assert.True(main.Label1.Visible)
+        main.Close()
+        Directory.Delete(folder, True)
+    End Sub
+
+    <Fact>
+    Public Sub SelectFolderWithoutFitsFilesShowsTheMessage()
+        Dim folder = NewFolder()
+        Dim seen As New List(Of String)
+
+        Dim main = Run(folder, seen)
+
+        Assert.Contains(seen, Function(name) name.Contains("Message"))
+        Assert.Empty(Directory.GetFiles(folder))
+        Assert.False(main.Label1.Visible)
+        main.Close()
+        Directory.Delete(folder, True)
+    End Sub
+
+End Class
