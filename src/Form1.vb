@@ -380,7 +380,8 @@ Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' LastIndexOf searches backward at most 35 characters from the end. With no backslash found,
+    ''' LastIndexOf searches backward at most 35 characters from the end, and no further than the
+    ''' start of the path. With no backslash found,
     ''' -1 + 1 = 0 keeps the whole path. Example: "...\M31_001.fit" becomes "M31_001.fit".
     ''' </summary>
     Public Sub SimpleFileName(ByRef FitsTarget)
@@ -389,7 +390,7 @@ Public Class Form1
         Dim SearchChar As Char
         SearchChar = "\"
         EndChar = FitsTarget.Length - 1
-        StartChar = 35
+        StartChar = Math.Min(35, FitsTarget.Length)
         StartChar = FitsTarget.LastIndexOf(SearchChar, EndChar, StartChar)
         StartChar += 1
         FitsTarget = FitsTarget.SubString(StartChar, EndChar - StartChar + 1)

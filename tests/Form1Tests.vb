@@ -34,7 +34,7 @@ Public Class Form1Tests
     End Sub
 
     Private Shared Function NewFolder() As String
-        Dim folder = Path.Combine(Path.GetTempPath(), "altitudes-tests-" & Guid.NewGuid().ToString("N"))
+        Dim folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N").Substring(0, 6))
         Directory.CreateDirectory(Path.Combine(folder, "night2"))
         Return folder
     End Function
@@ -49,6 +49,18 @@ Public Class Form1Tests
         answerer.Stop()
         Return main
     End Function
+
+    <Fact>
+    Public Sub SimpleFileNameKeepsWhatFollowsABackslashWithin35Characters()
+        Dim shortPath As String = "D:\M31\L_001.fit"
+        Dim longName = "D:\M31\" & New String("L"c, 30) & "_0001.fit"
+        Dim longPath As String = longName
+        Dim main As New Form1()
+        main.SimpleFileName(shortPath)
+        main.SimpleFileName(longPath)
+        Assert.Equal("L_001.fit", shortPath)
+        Assert.Equal(longName, longPath)
+    End Sub
 
     <Fact>
     Public Sub StartRunsTheAltitudesWindow()
