@@ -1,7 +1,3 @@
-Imports System.IO
-Imports System.Windows.Forms
-Imports Xunit
-
 Public Class Form1Tests
 
     ' Answers each dialog that the form opens: fills its text box, where it has one, and presses OK.
