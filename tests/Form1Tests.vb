@@ -1,7 +1,8 @@
 Public Class Form1Tests
 
-    ' Answers each dialog that the form opens: fills its text box, where it has one, and presses OK.
-    Private Shared Function AnswerDialogs(ByVal main As Form, ByVal answer As String, ByVal seen As List(Of String)) As Timer
+    ' Presses the button and answers each dialog that it opens: fills the dialog's text box, where
+    ' it has one, with 300 and presses OK. The names of the dialogs go into seen.
+    Private Shared Sub Press(ByVal main As Form, ByVal button As Button, ByVal seen As List(Of String))
         Dim answerer As New Timer With {.Interval = 200}
         AddHandler answerer.Tick,
             Sub()
@@ -9,14 +10,15 @@ Public Class Form1Tests
                     If dialog Is main Then Continue For
                     seen.Add(dialog.GetType().Name)
                     For Each box In Descendants(dialog).OfType(Of TextBox)()
-                        box.Text = answer
+                        box.Text = "300"
                     Next
                     Descendants(dialog).OfType(Of Button)().First(Function(b) b.Text = "OK").PerformClick()
                 Next
             End Sub
         answerer.Start()
-        Return answerer
-    End Function
+        button.PerformClick()
+        answerer.Stop()
+    End Sub
 
     Private Shared Function Descendants(ByVal parent As Control) As IEnumerable(Of Control)
         Return parent.Controls.Cast(Of Control).SelectMany(Function(c) {c}.Concat(Descendants(c)))
@@ -39,10 +41,8 @@ Public Class Form1Tests
         Dim main As New Form1()
         main.Show()
         main.FolderBrowserDialog1.SelectedPath = folder
-        Dim answerer = AnswerDialogs(main, "300", seen)
-        main.SltExpTime.PerformClick()
-        main.Button1.PerformClick()
-        answerer.Stop()
+        Press(main, main.SltExpTime, seen)
+        Press(main, main.Button1, seen)
         Return main
     End Function
 
@@ -61,14 +61,13 @@ Public Class Form1Tests
     <Fact>
     Public Sub StartRunsTheAltitudesWindow()
         Dim title As String = Nothing
-        Dim entry = GetType(Form1).Assembly.EntryPoint
         Dim onIdle As EventHandler =
             Sub()
                 title = Application.OpenForms(0).GetType().Name & " " & Application.OpenForms(0).Text
                 Application.OpenForms(0).Close()
             End Sub
         AddHandler Application.Idle, onIdle
-        entry.Invoke(Nothing, If(entry.GetParameters().Length = 0, Nothing, {New String() {}}))
+        GetType(Form1).Assembly.EntryPoint.Invoke(Nothing, Nothing)
         RemoveHandler Application.Idle, onIdle
         Assert.Equal("Form1 Altitudes", title)
     End Sub
@@ -77,9 +76,7 @@ Public Class Form1Tests
     Public Sub SelectExposureTimeShowsTheValue()
         Dim main As New Form1()
         main.Show()
-        Dim answerer = AnswerDialogs(main, "300", New List(Of String))
-        main.SltExpTime.PerformClick()
-        answerer.Stop()
+        Press(main, main.SltExpTime, New List(Of String))
         Assert.Equal("300", main.TextBox2.Text)
         Assert.True(main.TextBox2.Visible)
         main.Close()
