@@ -84,13 +84,14 @@ Public Class Form1
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         Dim FNFolderStr As String
 
-        ' On cancel, the scan runs on the previously selected folder.
+        ' On cancel, the scan runs on the previously selected folder, or not at all before one is.
         If FolderBrowserDialog1.ShowDialog = Windows.Forms.DialogResult.OK Then
             FNFolderStr = FolderBrowserDialog1.SelectedPath()
             ProcFldrName = FNFolderStr
             TextBox1.Text = "Selected " & ProcFldrName
             TextBox1.Visible = True
         End If
+        If ProcFldrName = Nothing Then Exit Sub
 
         FileCount = 0
         Compressed = 0
@@ -124,7 +125,7 @@ Public Class Form1
             ProgressBar1.Value = PB1Step
             ' Files whose first card is not "SIMPLE  =" are treated as compressed. They are
             ' skipped, but they still advance the progress bar.
-            If FitsHeader.Substring(0, 9).Equals("SIMPLE  =") Then
+            If FitsHeader.StartsWith("SIMPLE  =") Then
                 Compressed = 0
             Else
                 Compressed = 1
@@ -195,6 +196,9 @@ Public Class Form1
         Call SimpleFileName(FitsTarget)
 
         LightsArray(x, 0) = FitsTarget
+        ' A rejected frame leaves its row to the next file, so the cards a header may lack start empty.
+        LightsArray(x, 3) = Nothing
+        LightsArray(x, 5) = Nothing
 
         While FitsKeyTest <> "END"
 
@@ -358,8 +362,10 @@ Public Class Form1
         TextBox2.Visible = False
         Dim InputMessage As String
         InputMessage = "Please enter the matching exposure time (in seconds) for this Altitude file"
-        ' Until this runs, ExpValue is 0, so only frames with zero exposure are kept.
-        ExpValue = InputBox(InputMessage, "Exposure Time")
+        ' Until this runs, ExpValue is 0, so only frames with zero exposure are kept. A cancelled or
+        ' non-numeric entry keeps the previous value.
+        Dim ExpInput As String = InputBox(InputMessage, "Exposure Time")
+        If IsNumeric(ExpInput) Then ExpValue = ExpInput
         TextBox2.Text = ExpValue
         TextBox2.Visible = True
 

@@ -1,8 +1,10 @@
 Public Class Form1Tests
 
     ' Presses the button and answers each dialog that it opens: fills the dialog's text box, where
-    ' it has one, with 300 and presses OK. The names of the dialogs go into seen.
-    Private Shared Sub Press(ByVal main As Form, ByVal button As Button, ByVal seen As List(Of String))
+    ' it has one, with the answer and presses OK, or Cancel when the answer is Nothing. The names of
+    ' the dialogs go into seen.
+    Private Shared Sub Press(ByVal main As Form, ByVal button As Button, ByVal seen As List(Of String),
+                             Optional ByVal answer As String = "300")
         Dim answerer As New Timer With {.Interval = 200}
         AddHandler answerer.Tick,
             Sub()
@@ -10,14 +12,17 @@ Public Class Form1Tests
                     If dialog Is main Then Continue For
                     seen.Add(dialog.GetType().Name)
                     For Each box In Descendants(dialog).OfType(Of TextBox)()
-                        box.Text = "300"
+                        box.Text = answer
                     Next
-                    Descendants(dialog).OfType(Of Button)().First(Function(b) b.Text = "OK").PerformClick()
+                    Descendants(dialog).OfType(Of Button)().First(Function(b) b.Text = If(answer Is Nothing, "Cancel", "OK")).PerformClick()
                 Next
             End Sub
         answerer.Start()
-        button.PerformClick()
-        answerer.Stop()
+        Try
+            button.PerformClick()
+        Finally
+            answerer.Stop()
+        End Try
     End Sub
 
     Private Shared Function Descendants(ByVal parent As Control) As IEnumerable(Of Control)
@@ -78,6 +83,8 @@ Public Class Form1Tests
         main.Show()
         Press(main, main.SltExpTime, New List(Of String))
         Assert.Equal("300", main.TextBox2.Text)
+        Press(main, main.SltExpTime, New List(Of String), Nothing)
+        Assert.Equal("300", main.TextBox2.Text)
         Assert.True(main.TextBox2.Visible)
         main.Close()
     End Sub
@@ -90,6 +97,7 @@ Public Class Form1Tests
         WriteFits(Path.Combine(folder, "M31_003.fit"), "60.")
         WriteFits(Path.Combine(folder, "M31_SyncImage.fit"), "300.")
         WriteFits(Path.Combine(folder, "M31_004.fit"), "300.", "XTENSION")
+        File.WriteAllText(Path.Combine(folder, "M31_005.fit"), "abc" & vbLf)
 
         Dim main = Run(folder, New List(Of String))
 
@@ -102,6 +110,17 @@ Public Class Form1Tests
         Assert.True(main.Label1.Visible)
         main.Close()
         Directory.Delete(folder, True)
+    End Sub
+
+    <Fact>
+    Public Sub SelectFolderCancelledBeforeAnyFolderScansNothing()
+        Dim main As New Form1()
+        Dim seen As New List(Of String)
+        main.Show()
+        Press(main, main.Button1, seen, Nothing)
+        Assert.DoesNotContain(seen, Function(name) name.Contains("Message"))
+        Assert.False(main.Label1.Visible)
+        main.Close()
     End Sub
 
     <Fact>
