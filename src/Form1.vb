@@ -82,12 +82,9 @@ Public Class Form1
     Public EmptyFolder As Boolean
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
-        Dim FNFolderStr As String
-
         ' On cancel, the scan runs on the previously selected folder, or not at all before one is.
         If FolderBrowserDialog1.ShowDialog = Windows.Forms.DialogResult.OK Then
-            FNFolderStr = FolderBrowserDialog1.SelectedPath()
-            ProcFldrName = FNFolderStr
+            ProcFldrName = FolderBrowserDialog1.SelectedPath
             TextBox1.Text = "Selected " & ProcFldrName
             TextBox1.Visible = True
         End If
