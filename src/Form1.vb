@@ -257,7 +257,7 @@ Public Class Form1
             End If
 
             ' If a header has both keywords, the later card decides acceptance.
-            If FitsKeyTest.ToUpper.Contains("EXPTIME") = True Or FitsKeyTest.ToUpper.Contains("EXPOSURE") = True Then
+            If FitsKeyTest.ToUpper.Contains("EXPTIME") Or FitsKeyTest.ToUpper.Contains("EXPOSURE") Then
 
                 'Fits file does not seem to have an exposure for Bias frames
                 FitsExpose = FitsData.Substring(11, 19)
@@ -384,8 +384,8 @@ Public Class Form1
 
     ''' <summary>
     ''' LastIndexOf searches backward at most 35 characters from the end, and no further than the
-    ''' start of the path. With no backslash found,
-    ''' -1 + 1 = 0 keeps the whole path. Example: "...\M31_001.fit" becomes "M31_001.fit".
+    ''' start of the path. With no backslash found, -1 + 1 = 0 keeps the whole path. Example:
+    ''' "...\M31_001.fit" becomes "M31_001.fit".
     ''' </summary>
     Public Sub SimpleFileName(ByRef FitsTarget)
         Dim StartChar As Int32
@@ -396,7 +396,7 @@ Public Class Form1
         StartChar = Math.Min(35, FitsTarget.Length)
         StartChar = FitsTarget.LastIndexOf(SearchChar, EndChar, StartChar)
         StartChar += 1
-        FitsTarget = FitsTarget.SubString(StartChar, EndChar - StartChar + 1)
+        FitsTarget = FitsTarget.Substring(StartChar, EndChar - StartChar + 1)
 
     End Sub
 
